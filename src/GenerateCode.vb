@@ -332,10 +332,11 @@ Public Class GenerateCode
                         End If
                         addedFields = addedFields + 1
                     Next
-                    ' Counters advanced during the discarded first pass are reset here, so the
-                    ' second pass numbers from the start.
+                    ' Counters and lastField set during the discarded first pass are reset here,
+                    ' so the second pass numbers from the start.
                     doWhile = firstRun
                     firstRun = False
+                    lastField = False
                     addedFields = 1
                     ordinalAll = 0
                     ordinalMatched = -1

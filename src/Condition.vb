@@ -1,0 +1,6 @@
+<Serializable()> _
+Public Class Condition
+    Public CompProperty As String
+    Public CompOperator As String
+    Public CompValue As String
+End Class

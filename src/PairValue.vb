@@ -1,0 +1,3 @@
+<Serializable()> _
+Public Class PairValue
+End Class

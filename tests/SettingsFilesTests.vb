@@ -1,0 +1,28 @@
+Public Class SettingsFilesTests
+
+    <Fact>
+    Public Sub ParametersAndConfigSettingsSurviveSaveAndLoad()
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+        Dim generator As New GenerateCode
+        generator.ModifyProperty("OutputLanguage", "C#")
+        generator.ModifyProperty("Extra", "added")
+        Dim parametersFile As String = Path.Combine(folder, "parameters.bin")
+        Utils.SaveFile(parametersFile, generator.GenerateParameters)
+        Dim config As New ConfigSettings
+        config.Values("Custom1") = "one"
+        Dim configFile As String = Path.Combine(folder, "config.bin")
+        Utils.SaveFile(configFile, config)
+
+        Dim parameters = CType(Utils.LoadSerializedFile(parametersFile), GenerateParameters)
+        Dim loadedConfig = CType(Utils.LoadSerializedFile(configFile), ConfigSettings)
+
+        Assert.Equal("C#", parameters.Values("OutputLanguage"))
+        Assert.Equal("added", parameters.Values("Extra"))
+        Assert.Equal("All Tables", parameters.Values("Process"))
+        Assert.Equal(parametersFile, parameters.FileName)
+        Assert.Equal("one", loadedConfig.Values("Custom1"))
+        Assert.Equal(New String() {"Flag 1", ""}, loadedConfig.PairValues("Flag1"))
+        Assert.Equal(configFile, loadedConfig.FileName)
+    End Sub
+
+End Class
