@@ -235,8 +235,7 @@ Public Class GenerateCode
         engine.Globals("LongDate") = Now().ToLongDateString
         engine.Globals("ShortDate") = Now().ToShortDateString
         engine.Globals("LongTime") = Now().ToLongTimeString
-        ' The global really is named ShorTime; templates must use that spelling.
-        engine.Globals("ShorTime") = Now().ToShortTimeString
+        engine.Globals("ShortTime") = Now().ToShortTimeString
         ' Counts every column, ignored ones included.
         engine.Globals("FieldCount") = tableLayout.Columns.Count.ToString
 

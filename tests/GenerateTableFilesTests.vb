@@ -22,7 +22,7 @@ Public Class GenerateTableFilesTests
         Next
         Dim layout As New LayoutTemplate
         Dim main As New MainLevelTemplate With {.PrefixTemplate = "Class <#shout(TableName)#> ' <#TableDescription#> on <#ServerName#>/<#DataSourceName#>" & vbLf,
-                                                 .PostFixTemplate = "End Class ' <#AllFields#>" & vbLf}
+                                                 .PostFixTemplate = "End Class ' <#AllFields#> <#FieldCount#>" & vbLf & "' <#ShortTime#>"}
         main.Sections.Add(New SectionTemplate With {.Description = "fields", .Detail = "  Dim <#FieldName#><#REP,#>" & vbLf})
         layout.MainLevels.Add(main)
         Dim parameters As New GenerateParameters
@@ -42,8 +42,9 @@ Public Class GenerateTableFilesTests
         generator.ScriptLogic = "def shout(s):" & vbLf & "    return s.upper()"
         generator.GenerateOutput()
 
-        Assert.Equal("Class CUSTOMER ' Customer rows on srv/ds" & vbLf & "  Dim Id," & vbLf & "  Dim Name" & vbLf &
-                     "End Class ' Id AS Integer,Name AS String" & vbLf, File.ReadAllText(Path.Combine(folder, "Customer.vb")))
+        Dim lines() As String = File.ReadAllText(Path.Combine(folder, "Customer.vb")).Split(CChar(vbLf))
+        Assert.Equal({"Class CUSTOMER ' Customer rows on srv/ds", "  Dim Id,", "  Dim Name", "End Class ' Id AS Integer,Name AS String 2"}, lines.Take(4))
+        Assert.True(DateTime.TryParse(lines(4).Substring(2), Nothing), lines(4))
         Assert.False(File.Exists(Path.Combine(folder, "Audit.vb")))
     End Sub
 
