@@ -343,9 +343,9 @@ Public Class GenerateCode
                 outputText = outputText & ProcessTemplate(sg.PostFixTemplate)
             End If
         Next
-        ' Kept in a field so GenerateOutput can append it when building a single file.
+        ' Kept in a field so GenerateOutput can append it once, at the end, with BuildRootOnce.
         rootPostTemplate = ProcessTemplate(mainLevel.PostFixTemplate)
-        If (buildRootOnce = True And tableBuildCount = 0) Or buildRootOnce = False Then
+        If buildRootOnce = False Then
             outputText = outputText & rootPostTemplate
         End If
 
