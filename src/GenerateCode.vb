@@ -331,8 +331,8 @@ Public Class GenerateCode
                         End If
                         addedFields = addedFields + 1
                     Next
-                    ' Counters and lastField set during the discarded first pass are reset here,
-                    ' so the second pass numbers from the start.
+                    ' Counters advanced during the discarded first pass are reset here, so the
+                    ' second pass numbers from the start.
                     doWhile = firstRun
                     firstRun = False
                     lastField = False
@@ -343,7 +343,7 @@ Public Class GenerateCode
                 outputText = outputText & ProcessTemplate(sg.PostFixTemplate)
             End If
         Next
-        ' Kept in a field so GenerateOutput can append it once, at the end, with BuildRootOnce.
+        ' Kept in a field so GenerateOutput can append it when building a single file.
         rootPostTemplate = ProcessTemplate(mainLevel.PostFixTemplate)
         If buildRootOnce = False Then
             outputText = outputText & rootPostTemplate
