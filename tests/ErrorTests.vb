@@ -2,7 +2,7 @@ Public Class ErrorTests
 
     <Fact>
     Public Sub MissingOrWrongFilesRaiseCodeGenException()
-        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+        Dim folder As String = NewFolder()
         Dim parametersFile As String = Path.Combine(folder, "parameters.bin")
         Utils.SaveFile(parametersFile, New GenerateParameters)
         Dim generator As New GenerateCode
@@ -23,11 +23,9 @@ Public Class ErrorTests
     <Fact>
     Public Sub ConditionOnUnknownGlobalRaisesCodeGenException()
         Dim entry As New DataTypeTemplate With {.Level = 1, .Type = "Any Data Type", .FieldType = "All fields", .Template = "x"}
-        entry.Conditions.Add(New Condition With {.CompProperty = "NoSuchGlobal", .CompOperator = "Equals (=)", .CompValue = "1"})
-        Dim sg As New SectionTemplate With {.Description = "columns"}
-        sg.DataTypes.Add(entry)
+        entry.Conditions.Add(Cond("NoSuchGlobal", "1"))
 
-        Assert.Throws(Of CodeGenException)(Function() Generate(NewMain("", "", sg), {NewTable("T", NewColumn("Id", "Integer"))}, ""))
+        Assert.Throws(Of CodeGenException)(Function() Generate(NewMain("", "", Section("columns", entry)), {NewTable("T", NewColumn("Id", "Integer"))}, ""))
     End Sub
 
 End Class

@@ -24,10 +24,24 @@ Module Inputs
         Return main
     End Function
 
+    Function NewFolder() As String
+        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+    End Function
+
+    Function Section(ByVal description As String, ByVal ParamArray entries() As DataTypeTemplate) As SectionTemplate
+        Dim sg As New SectionTemplate With {.Description = description}
+        sg.DataTypes.AddRange(entries)
+        Return sg
+    End Function
+
+    Function Cond(ByVal compProperty As String, ByVal compValue As String) As Condition
+        Return New Condition With {.CompProperty = compProperty, .CompOperator = "Equals (=)", .CompValue = compValue}
+    End Function
+
     ' Saves the three files into a new folder, generates with the given "Key=Value" parameters and
     ' returns the folder.
     Function Generate(ByVal main As MainLevelTemplate, ByVal tables() As TableLayout, ByVal scriptLogic As String, ByVal ParamArray parameterValues() As String) As String
-        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+        Dim folder As String = NewFolder()
         Dim server As New DatabaseServer With {.Name = "srv"}
         Dim db As New Database With {.DataSourceName = "ds"}
         For Each table In tables

@@ -2,7 +2,7 @@ Public Class SettingsFilesTests
 
     <Fact>
     Public Sub ParametersAndConfigSettingsSurviveSaveAndLoad()
-        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+        Dim folder As String = NewFolder()
         Dim generator As New GenerateCode
         generator.ModifyProperty("OutputLanguage", "C#")
         generator.ModifyProperty("Extra", "added")

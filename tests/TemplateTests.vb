@@ -1,15 +1,5 @@
 Public Class TemplateTests
 
-    Private Function Section(ByVal description As String, ByVal ParamArray entries() As DataTypeTemplate) As SectionTemplate
-        Dim sg As New SectionTemplate With {.Description = description}
-        sg.DataTypes.AddRange(entries)
-        Return sg
-    End Function
-
-    Private Function Cond(ByVal compProperty As String, ByVal compValue As String) As Condition
-        Return New Condition With {.CompProperty = compProperty, .CompOperator = "Equals (=)", .CompValue = compValue}
-    End Function
-
     <Fact>
     Public Sub EvaluatesTemplateExpressions()
         Dim detail As New SectionTemplate With {.Description = "fields",
