@@ -23,6 +23,11 @@ Public Class SettingsFilesTests
         Assert.Equal("one", loadedConfig.Values("Custom1"))
         Assert.Equal(New String() {"Flag 1", ""}, loadedConfig.PairValues("Flag1"))
         Assert.Equal(configFile, loadedConfig.FileName)
+
+        ' A file that holds any other type is refused before that type is built.
+        Dim otherFile As String = Path.Combine(folder, "other.bin")
+        Utils.SaveFile(otherFile, New Version(1, 2))
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Function() Utils.LoadSerializedFile(otherFile))
     End Sub
 
 End Class
