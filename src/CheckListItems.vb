@@ -12,12 +12,12 @@ Public Class CheckListItems
         End Set
     End Property
 
-    Public Property Value() As Boolean
+    Public Property Value() As String
         Get
-            Return CBool(_value)
+            Return _value
         End Get
-        Set(ByVal Value As Boolean)
-            _value = CStr(Value)
+        Set(ByVal Value As String)
+            _value = Value
         End Set
     End Property
 

@@ -208,11 +208,12 @@ Public Class GenerateCode
 
         For Each field In tableLayout.Columns
             If field.Ignore = False Then
-                ' Saves the original type before it is overwritten in place below.
-                AddUpdateDictionary(field.Values, "ProperNETDataType", field.Values("NETDataType").Value)
+                ' Saves the original type once, before it is overwritten in place below, so a later
+                ' main level or run converts from the original.
+                If Not field.Values.ContainsKey("ProperNETDataType") Then AddUpdateDictionary(field.Values, "ProperNETDataType", field.Values("NETDataType").Value)
                 AddUpdateDictionary(field.Values, "BaseDataType", field.BaseDataType)
                 AddUpdateDictionary(field.Values, "GenericType", field.GenericType)
-                NETDataType = GetNETType(outputLanguage, field.Values("NETDataType").Value)
+                NETDataType = GetNETType(outputLanguage, field.Values("ProperNETDataType").Value)
                 field.Values("NETDataType").Value = NETDataType
                 allFields = allFields & BuildVariable(outputLanguage, field.Name, NETDataType)
                 If field.IsKey = False Then
@@ -245,16 +246,18 @@ Public Class GenerateCode
         End If
         For Each c In generateProperties.Values
             If c.Value Is Nothing = False Then
-                ' A parameter value with a placeholder such as "<#TableName#>.vb" sets the global
+                ' A parameter value with placeholders such as "<#TableName#>.vb" sets the global
                 ' of the same key to, for example, "Customer.vb". The parameter itself is left as
-                ' it was. Only word characters may appear inside the placeholder.
+                ' it was. Only word characters may appear inside a placeholder.
+                Dim expandedValue As String = c.Value
                 For Each match As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(c.Value.ToString, LeftSearch & "\w*" & RightSearch)
                     tableName = match.ToString
                     ' Strips two characters at each end. The markers also enter the regex
                     ' unescaped, so this assumes two-character markers without regex meaning.
                     tableName = tableName.Substring(2, tableName.Length - 4)
                     tableName = engine.Evaluate(tableName).ToString
-                    engine.Globals(c.Key) = c.Value.Replace(match.ToString, tableName)
+                    expandedValue = expandedValue.Replace(match.ToString, tableName)
+                    engine.Globals(c.Key) = expandedValue
                 Next
             End If
         Next
@@ -605,6 +608,8 @@ Public Class GenerateCode
                 End If
             End Try
         End While
+        ' With no closing marker, an inner call's expression runs to the end of the text.
+        lastLength = procString.Length + LeftSearch.Length
         processedText = processedText & procString.Substring(currentLength)
         Return processedText
     End Function

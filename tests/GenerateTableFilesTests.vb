@@ -8,12 +8,12 @@ Public Class GenerateTableFilesTests
                                                 "End Class ' <#AllFields#> <#FieldCount#>" & vbLf & "' <#ShortTime#>",
                                                 New SectionTemplate With {.Description = "fields", .Detail = "  Dim <#FieldName#><#REP,#>" & vbLf})
         Dim folder As String = Generate(main, {NewTable("Customer", NewColumn("Id", "Integer", True), NewColumn("Name", "String")), audit},
-                                        "def shout(s):" & vbLf & "    return s.upper()", "OutputFile=<#TableName#>.vb")
+                                        "def shout(s):" & vbLf & "    return s.upper()", "OutputFile=<#DatabaseName#>_<#TableName#>.vb")
 
-        Dim lines() As String = Output(folder, "Customer.vb").Split(CChar(vbLf))
+        Dim lines() As String = Output(folder, "Shop_Customer.vb").Split(CChar(vbLf))
         Assert.Equal({"Class CUSTOMER ' Customer rows on srv/ds", "  Dim Id,", "  Dim Name", "End Class ' Id AS Integer,Name AS String 2"}, lines.Take(4))
         Assert.True(DateTime.TryParse(lines(4).Substring(2), Nothing), lines(4))
-        Assert.False(File.Exists(Path.Combine(folder, "Audit.vb")))
+        Assert.False(File.Exists(Path.Combine(folder, "Shop_Audit.vb")))
     End Sub
 
     <Fact>

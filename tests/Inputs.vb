@@ -39,8 +39,12 @@ Module Inputs
     End Function
 
     ' Saves the three files into a new folder, generates with the given "Key=Value" parameters and
-    ' returns the folder.
+    ' returns the folder. The layout holds the given main levels.
     Function Generate(ByVal main As MainLevelTemplate, ByVal tables() As TableLayout, ByVal scriptLogic As String, ByVal ParamArray parameterValues() As String) As String
+        Return Generate({main}, tables, scriptLogic, parameterValues)
+    End Function
+
+    Function Generate(ByVal mains() As MainLevelTemplate, ByVal tables() As TableLayout, ByVal scriptLogic As String, ByVal ParamArray parameterValues() As String) As String
         Dim folder As String = NewFolder()
         Dim server As New DatabaseServer With {.Name = "srv"}
         Dim db As New Database With {.DataSourceName = "ds"}
@@ -49,7 +53,7 @@ Module Inputs
         Next
         server.Databases.Add("Shop", db)
         Dim layout As New LayoutTemplate
-        layout.MainLevels.Add(main)
+        layout.MainLevels.AddRange(mains)
         Dim parameters As New GenerateParameters
         parameters.Values("OutputDirectory") = folder
         parameters.Values("OutputFile") = "<#TableName#>.txt"

@@ -58,9 +58,12 @@ Public Class TemplateTests
     <Fact>
     Public Sub WritesTypesInTheOutputLanguage()
         Dim main As MainLevelTemplate = NewMain("", "(<#AllFields#>)(<#AllKeys#>)(<#AllFieldsNoKeys#>)", New SectionTemplate With {.Description = "f", .Detail = "<#NETDataType#> <#FieldName#>;"})
-        Dim folder As String = Generate(main, {NewTable("T", NewColumn("Id", "Integer", True), NewColumn("Name", "String"), NewColumn("Price", "Decimal"))}, "", "OutputLanguage=C#")
+        ' A second main level still sees the original types.
+        Dim proper As MainLevelTemplate = NewMain("", "", New SectionTemplate With {.Description = "p", .Detail = ";<#ProperNETDataType#>"})
+        Dim folder As String = Generate({main, proper}, {NewTable("T", NewColumn("Id", "Integer", True), NewColumn("Name", "String"), NewColumn("Price", "Decimal"))}, "",
+                                        "OutputLanguage=C#", "BuildSingleFile=True", "OutputFile=T.txt")
 
-        Assert.Equal("int Id;string Name;Decimal Price;(int Id,string Name,Decimal Price)(int Id)(string Name,Decimal Price)", Output(folder, "T.txt"))
+        Assert.Equal("int Id;string Name;Decimal Price;(int Id,string Name,Decimal Price)(int Id)(string Name,Decimal Price);Integer;String;Decimal", Output(folder, "T.txt"))
     End Sub
 
     <Fact>
