@@ -246,9 +246,9 @@ Public Class GenerateCode
         End If
         For Each c In generateProperties.Values
             If c.Value Is Nothing = False Then
-                ' A parameter value with placeholders such as "<#TableName#>.vb" sets the global
+                ' A parameter value with a placeholder such as "<#TableName#>.vb" sets the global
                 ' of the same key to, for example, "Customer.vb". The parameter itself is left as
-                ' it was. Only word characters may appear inside a placeholder.
+                ' it was. Only word characters may appear inside the placeholder.
                 Dim expandedValue As String = c.Value
                 For Each match As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(c.Value.ToString, LeftSearch & "\w*" & RightSearch)
                     tableName = match.ToString
