@@ -142,7 +142,7 @@ Public Class GenerateCode
         ' expression.
         engine = New PythonEngine()
         engine.Import("Site")
-        engine.Execute(_scriptLogic)
+        engine.Execute(ScriptLogic)
         ' Appending "" turns Nothing into an empty string.
         engine.Globals("DataSourceName") = dbServer.Databases(generateProperties.Values("DatabaseName")).DataSourceName & ""
         engine.Globals("DBConnectionString") = dbServer.Databases(generateProperties.Values("DatabaseName")).ConnectionString & ""
