@@ -626,9 +626,8 @@ Public Class GenerateCode
                 Else
                     funcResult = ""
                 End If
-            ElseIf Left(functionName, 3 + 7).ToUpper = "ISNULLABLE" Then
+            ElseIf Left(functionName, 10).ToUpper = "ISNULLABLE" Then
                 Dim lastPart As Integer
-                Dim useTrue As Integer
                 ' Both separators are required. For "ISNULLABLE\|\int?\|\int", lastPart is 17,
                 ' giving "int?" when IS_NULLABLE is YES or TRUE and "int" otherwise.
                 lastPart = InStr(10 + funcSeperator.Length, functionName, funcSeperator, CompareMethod.Binary) - 1
@@ -637,7 +636,6 @@ Public Class GenerateCode
                 Else
                     funcResult = functionName.Substring(lastPart + funcSeperator.Length)
                 End If
-                useTrue = 1
             Else
                 Dim firstSep As Integer
                 Dim funcValue As Object
