@@ -278,13 +278,11 @@ Public Class GenerateCode
             End If
             lastNonKey = fld.Name
         Next
-        Dim addedFields As Integer
         For Each sg In mainLevel.Sections
             Dim newColText As String
             If EvalSectionCondition(sg, tableLayout) Then
                 outputText = outputText & ProcessTemplate(sg.PrefixTemplate)
                 lastField = False
-                addedFields = 1
                 ordinalAll = 0
                 ' Starts at -1 so the first matched entry gets OrdinalMatched 0.
                 ordinalMatched = -1
@@ -332,14 +330,12 @@ Public Class GenerateCode
                             End If
 
                         End If
-                        addedFields = addedFields + 1
                     Next
                     ' Counters advanced during the discarded first pass are reset here, so the
                     ' second pass numbers from the start.
                     doWhile = firstRun
                     firstRun = False
                     lastField = False
-                    addedFields = 1
                     ordinalAll = 0
                     ordinalMatched = -1
                 End While
