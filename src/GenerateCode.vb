@@ -564,7 +564,7 @@ Public Class GenerateCode
         Return result
     End Function
 
-    Public Function ProcessExpressions(ByVal procString As String, ByRef lastLength As String, ByRef currentCol As Column) As String
+    Public Function ProcessExpressions(ByVal procString As String, ByRef lastLength As Integer, ByRef currentCol As Column) As String
         Dim processedText As String = ""
         Dim subLength As Integer
         Dim currentLength As Integer
