@@ -251,12 +251,12 @@ Public Class GenerateCode
                 ' it was. Only word characters may appear inside the placeholder.
                 Dim expandedValue As String = c.Value
                 For Each match As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(c.Value.ToString, LeftSearch & "\w*" & RightSearch)
-                    tableName = match.ToString
+                    Dim placeholder As String = match.ToString
                     ' Strips two characters at each end. The markers also enter the regex
                     ' unescaped, so this assumes two-character markers without regex meaning.
-                    tableName = tableName.Substring(2, tableName.Length - 4)
-                    tableName = engine.Evaluate(tableName).ToString
-                    expandedValue = expandedValue.Replace(match.ToString, tableName)
+                    placeholder = placeholder.Substring(2, placeholder.Length - 4)
+                    placeholder = engine.Evaluate(placeholder).ToString
+                    expandedValue = expandedValue.Replace(match.ToString, placeholder)
                     engine.Globals(c.Key) = expandedValue
                 Next
             End If
