@@ -250,7 +250,7 @@ Public Class GenerateCode
                 ' of the same key to, for example, "Customer.vb". The parameter itself is left as
                 ' it was. Only word characters may appear inside the placeholder.
                 Dim expandedValue As String = c.Value
-                For Each match As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(c.Value.ToString, LeftSearch & "\w*" & RightSearch)
+                For Each match As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(c.Value, LeftSearch & "\w*" & RightSearch)
                     Dim placeholder As String = match.ToString
                     ' Strips two characters at each end. The markers also enter the regex
                     ' unescaped, so this assumes two-character markers without regex meaning.
@@ -400,14 +400,10 @@ Public Class GenerateCode
         Else
             value = "False"
         End If
-        Dim returnValue As String
-        Dim boolValue As Boolean
-        boolValue = CBool(value)
-        returnValue = boolValue.ToString
         If language = "C#" Then
-            returnValue = returnValue.ToLower
+            value = value.ToLower
         End If
-        Return returnValue
+        Return value
     End Function
 
     Public Function ProcessTemplate(ByVal templateText As String) As String
